@@ -25,9 +25,12 @@ Module Program
             If Context.Request.Url.AbsolutePath.EndsWith("/version.txt") Then
                 Body = IO.File.ReadAllText(IO.Path.Combine(Folder, "version.txt")).Trim
             ElseIf Value("cmd") = "titles" Then
-                Dim Matches = Profiles.Where(Function(p) (Value("loc") = "All" OrElse p.<ID_LocalityDesc>.Value = Value("loc")) AndAlso
-                    (TitleMatches(p.<Title>.Value, Value("search"), Value("within")) OrElse
-                    (Value("original").ToLower = "true" AndAlso TitleMatches(p.<OriginalTitle>.Value, Value("search"), Value("within")))))
+                Dim Search As String = Value("search")
+                Dim Locality As String = Value("loc")
+                Dim Within As Boolean = Value("within").ToLower = "true"
+                Dim Original As Boolean = Value("original").ToLower = "true"
+                Dim Matches = Profiles.Where(Function(p) (Locality = "All" OrElse p.<ID_LocalityDesc>.Value = Locality) AndAlso
+                    (TitleMatches(p.<Title>.Value, Search, Within) OrElse (Original AndAlso TitleMatches(p.<OriginalTitle>.Value, Search, Within))))
                 Body = New XElement("Titles", From p In Matches Select New XElement("DVD", From Name In ListFields Select p.Element(Name))).ToString
             ElseIf Value("cmd") = "xml" Then
                 Body = Profiles.Where(Function(p) p.<ID>.Value = Value("pid")).Select(Function(p) p.ToString).FirstOrDefault
@@ -44,11 +47,11 @@ Module Program
 
     End Sub
 
-    ''' <summary>A title matches when it starts with Search, or holds it anywhere when Within is "True".</summary>
-    Function TitleMatches(Title As String, Search As String, Within As String) As Boolean
+    ''' <summary>A title matches when it starts with Search, or holds it anywhere when Within is set.</summary>
+    Function TitleMatches(Title As String, Search As String, Within As Boolean) As Boolean
 
         If Title Is Nothing Then Return False
-        If Within.ToLower = "true" Then Return Title.IndexOf(Search, StringComparison.OrdinalIgnoreCase) >= 0
+        If Within Then Return Title.IndexOf(Search, StringComparison.OrdinalIgnoreCase) >= 0
         Return Title.StartsWith(Search, StringComparison.OrdinalIgnoreCase)
 
     End Function
