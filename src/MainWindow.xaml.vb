@@ -229,9 +229,7 @@ Partial Public Class MainWindow
 				EnableInput(False)
 				txtNumHits.Text = String.Empty
 				m_Locality = cboLocality.SelectedValue
-				' IsChecked.ToString gives "True" or "False", which converts back to Boolean on
-				' assignment.
-				m_Within = chkWithin.IsChecked.ToString
+				m_Within = chkWithin.IsChecked
 				' The title is sent as typed. Only the emptiness check above trims it.
 				m_BgwSearch.RunWorkerAsync(txtTitle.Text)
 			End If
@@ -562,7 +560,6 @@ Partial Public Class MainWindow
 		Dim Color As String = String.Empty
 		Dim ColorList As New List(Of String)
 		Dim HDRval As String = String.Empty
-		Dim DynamicRangeStr As String
 		Dim DynamicRangeList As New List(Of String)
 		Dim DynamicRangeNode As Xml.XmlNode
 		Dim ucData As ucData

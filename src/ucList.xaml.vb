@@ -255,7 +255,7 @@ Public Class ucList
             If Not (grdList.SelectedItem Is Nothing) Then
                 Dim drView As DataRowView = CType(grdList.SelectedItem, DataRowView)
                 ' Only the part before the locality suffix is copied.
-                Dim ID As String = CStr(CStr(drView.Item(eColName.RawID)).Split(CChar("."))(0))
+                Dim ID As String = CStr(drView.Item(eColName.RawID)).Split(CChar("."))(0)
                 Clipboard.SetText(ID)
             End If
         Catch ex As Exception
